@@ -56,7 +56,7 @@ Public Class Watcher
             ' text leaves "1234", which CInt turns into 1234.
             Dim processID As String = e.FullPath
             processID = Replace(processID, ".txt", "")
-            processID = Replace(processID, "C:\Temp\Edgecam\MDM\open", "")
+            processID = Replace(processID, "C:\Temp\Edgecam\MDM" & Path.DirectorySeparatorChar & "open", "")
             ' Requests addressed to other process IDs are ignored, so several instances can share
             ' one folder.
             If CInt(processID) = instanceID Then
