@@ -37,7 +37,11 @@ Public Class Watcher
         ' Only .txt names raise events.
         watcher.Filter = "*.txt"
 
-        ' All three event kinds go to OnChanged, which filters on ChangeType itself.
+        ' All three event kinds go to OnChanged, which filters on ChangeType itself; they are removed
+        ' first, so a second call to Run leaves one handler for each.
+        RemoveHandler watcher.Changed, AddressOf OnChanged
+        RemoveHandler watcher.Created, AddressOf OnChanged
+        RemoveHandler watcher.Deleted, AddressOf OnChanged
         AddHandler watcher.Changed, AddressOf OnChanged
         AddHandler watcher.Created, AddressOf OnChanged
         AddHandler watcher.Deleted, AddressOf OnChanged
@@ -53,26 +57,29 @@ Public Class Watcher
         If e.ChangeType = IO.WatcherChangeTypes.Created Then
 
             ' For C:\Temp\Edgecam\MDM\open1234.txt, stripping ".txt" and the folder-and-prefix
-            ' text leaves "1234", which CInt turns into 1234.
+            ' text leaves "1234", which Integer.TryParse turns into 1234; other .txt names are
+            ' passed over.
             Dim processID As String = e.FullPath
             processID = Replace(processID, ".txt", "")
             processID = Replace(processID, "C:\Temp\Edgecam\MDM" & Path.DirectorySeparatorChar & "open", "")
             ' Requests addressed to other process IDs are ignored, so several instances can share
             ' one folder.
-            If CInt(processID) = instanceID Then
+            Dim requestID As Integer
+            If Integer.TryParse(processID, requestID) AndAlso requestID = instanceID Then
 
                 Dim temppath As String = System.IO.Path.ChangeExtension(e.FullPath(), "temp")
 
                 Dim fileread = False
 
-                ' The copy is retried every 500 ms until it succeeds, for example while the writer
-                ' still holds the file; the request is then read from the copy rather than the
-                ' original.
+                ' The copy, replacing one left from an earlier run, is retried every 500 ms until it
+                ' succeeds, for example while the writer still holds the file, or until the request is
+                ' gone; the request is then read from the copy rather than the original.
                 Do
                     Try
-                        System.IO.File.Copy(e.FullPath, temppath)
+                        System.IO.File.Copy(e.FullPath, temppath, True)
                         fileread = True
                     Catch ex As Exception
+                        If Not File.Exists(e.FullPath) Then Exit Sub
                         Thread.Sleep(500)
                         fileread = False
                     End Try
@@ -83,6 +90,8 @@ Public Class Watcher
                 Dim fileString = sr.ReadLine()
                 sr.Close()
                 File.Delete(temppath)
+                ' A request that is empty or lacks the "|" is left in place unread.
+                If fileString Is Nothing OrElse fileString.IndexOf("|") < 0 Then Exit Sub
                 ' For "7|D:\Jobs\part.igs", fileID becomes 7 and fileString becomes
                 ' "D:\Jobs\part.igs".
                 fileID = fileString.Substring(0, fileString.IndexOf("|"))
@@ -107,9 +116,11 @@ Public Class Watcher
                 Dim ret As Short = pci.ExecCommand(myCmd, di)
                 pci.FreeDigInfo(di)
                 pci.FreeCommand(myCmd)
+                myCmd = 0
 
                 ' Extensions are compared case-insensitively; step, stp, sldprt, prt and pmod all
-                ' share command (3,5).
+                ' share command (3,5). Any other type leaves myCmd at 0, so nothing is imported or
+                ' saved.
                 If String.Compare(filetype, "ppf", True) = 0 Then
                     myCmd = pci.InitCommand(3, 3)
                 End If
@@ -129,32 +140,34 @@ Public Class Watcher
                     myCmd = pci.InitCommand(3, 5)
                 End If
 
-                pci.ClearMods(myCmd)
-                ' Modifier 14 carries the input path here and the output path in the later
-                ' command.
-                pci.SetModifier(myCmd, 14, fileString)
+                If myCmd <> 0 Then
+                    pci.ClearMods(myCmd)
+                    ' Modifier 14 carries the input path here and the output path in the later
+                    ' command.
+                    pci.SetModifier(myCmd, 14, fileString)
 
-                ' Only IGES imports receive these four extra modifiers, with 137 given the text
-                ' "0.002".
-                If String.Compare(filetype, "iges", True) = 0 Or String.Compare(filetype, "igs", True) = 0 Then
-                    pci.SetModifier(myCmd, 121, "<No>")
-                    pci.SetModifier(myCmd, 135, "<Yes>")
-                    pci.SetModifier(myCmd, 136, "<Yes>")
-                    pci.SetModifier(myCmd, 137, "0.002")
-                End If
+                    ' Only IGES imports receive these four extra modifiers, with 137 given the text
+                    ' "0.002".
+                    If String.Compare(filetype, "iges", True) = 0 Or String.Compare(filetype, "igs", True) = 0 Then
+                        pci.SetModifier(myCmd, 121, "<No>")
+                        pci.SetModifier(myCmd, 135, "<Yes>")
+                        pci.SetModifier(myCmd, 136, "<Yes>")
+                        pci.SetModifier(myCmd, 137, "0.002")
+                    End If
 
-                di = pci.InitDigInfo
-                ret = pci.ExecCommand(myCmd, di)
-                pci.FreeDigInfo(di)
-                pci.FreeCommand(myCmd)
-
-                ' A ppf input is loaded as is, while every other type is followed by command
-                ' (19,3) with modifier 14 set to ppffile.
-                If String.Compare(filetype, "ppf", True) <> 0 Then
-                    myCmd = pci.InitCommand(19, 3)
-                    pci.SetModifier(myCmd, 14, ppffile)
-                    ret = pci.ExecCommand(myCmd, -1)
+                    di = pci.InitDigInfo
+                    ret = pci.ExecCommand(myCmd, di)
+                    pci.FreeDigInfo(di)
                     pci.FreeCommand(myCmd)
+
+                    ' A ppf input is loaded as is, while every other type is followed by command
+                    ' (19,3) with modifier 14 set to ppffile.
+                    If String.Compare(filetype, "ppf", True) <> 0 Then
+                        myCmd = pci.InitCommand(19, 3)
+                        pci.SetModifier(myCmd, 14, ppffile)
+                        ret = pci.ExecCommand(myCmd, -1)
+                        pci.FreeCommand(myCmd)
+                    End If
                 End If
 
                 pci.Response(0)

@@ -63,12 +63,23 @@ Public Class JobTests
     Public Sub PpfRequestIsOpenedAndOtherInstancesRequestIsLeft()
         Printed()
         Request("8|other.ppf", id + 1)
+        ' A temporary copy left from an earlier run is replaced.
+        File.WriteAllText(Path.Combine(mdm, "open" & id & ".temp"), "8|other.ppf")
         Request("9|job.PPF")
         Assert.True(File.Exists(Path.Combine(mdm, "open" & (id + 1) & ".txt")))
         Dim text = Printed()
         Assert.Contains("PCI ExecCommand 3,3 14=job.PPF" & Environment.NewLine, text)
         Assert.DoesNotContain("19,3", text)
         Assert.DoesNotContain("other.ppf", text)
+    End Sub
+
+    <Fact>
+    Public Sub RequestOfAnotherTypeOnlyPromptsToSave()
+        Printed()
+        Request("10|notes.doc")
+        Assert.Equal(String.Join(Environment.NewLine, {
+            "PCI Response 1", "PCI ErrorLevel 0", "PCI ExecCommand 9,0 339=<Yes>",
+            "PCI Response 0", "PCI ErrorLevel 1", ""}), Printed())
     End Sub
 
     <Fact>
