@@ -17,7 +17,6 @@ Public Class EC_Functions
         If lCommand <> 0 Then
             PDI.Clear_PAMS_Mods(lCommand)
             PDI.Set_Mod_Def_Value(lCommand, 339, "Yes", True)
-            PDI.Execute_PAMS_Command(lCommand)
             nRetVal1 = PDI.Execute_PAMS_Command(lCommand)
         End If
 
@@ -45,6 +44,7 @@ Public Class EC_Functions
         di = pci.InitDigInfo
         ret = pci.ExecCommand(myCmd, di)
         pci.FreeDigInfo(di)
+        pci.FreeCommand(myCmd)
 
         myCmd = pci.InitCommand(3, 3)
         pci.ClearMods(myCmd)
@@ -53,6 +53,7 @@ Public Class EC_Functions
         pci.SetPackage(1)
         ret = pci.ExecCommand(myCmd, di)
         pci.FreeDigInfo(di)
+        pci.FreeCommand(myCmd)
     End Sub
 
 End Class

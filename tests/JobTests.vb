@@ -122,7 +122,7 @@ Public Class JobTests
         functions.OpenFilePDI("dir/job.ppf")
         Assert.Equal(String.Join(Environment.NewLine, {
             "PCI ExecCommand 9,0 339=<Yes>", "PCI SetPackage 1", "PCI ExecCommand 3,3 14=dir/job.ppf",
-            "PDI Execute_PAMS_Command 9,0 339=Yes", "PDI Execute_PAMS_Command 9,0 339=Yes",
-            "PDI Execute_PAMS_Command 3,3 14=dir/job.ppf", ""}), Printed())
+            "PDI Execute_PAMS_Command 9,0 339=Yes", "PDI Execute_PAMS_Command 3,3 14=dir/job.ppf", ""}),
+            Printed())
     End Sub
 End Class
