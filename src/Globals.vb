@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Module Globals
     Public pci As Edgecam.PCI
     ''' <summary>

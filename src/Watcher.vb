@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Threading
 Imports System.Security.Permissions
-Imports PDINet
 
 Public Class Watcher
     ''' <summary>
