@@ -10,7 +10,6 @@ Public Class CIMCOReport
     ''' </summary>
     Public Sub GenerateTextReport()
         Dim dirpath As String
-        dirpath = ""
         ' C:\Temp\Edgecam\Reports is built one level at a time, as CheckEvents builds Instances;
         ' it is not the MDM folder, where a .txt would raise Watcher.
         dirpath = "C:\Temp"
@@ -27,7 +26,6 @@ Public Class CIMCOReport
         End If
 
         Dim filename As String
-        filename = ""
         filename = dirpath & "\report" & fileID.ToString & ".txt"
 
         System.IO.File.WriteAllText(filename, fileID.ToString & "|" & instanceID.ToString & vbCrLf)

@@ -46,11 +46,10 @@ Public Class CheckEvents
             If cmd = 1684 Then
                 ' The process ID is kept in instanceID so that Watcher.OnChanged acts only on
                 ' request files named open<ID>.txt for this instance.
-                Dim id As Integer = Process.GetCurrentProcess().Id()
+                Dim id As Integer = Process.GetCurrentProcess().Id
                 instanceID = id
 
                 Dim dirpath As String
-                dirpath = ""
                 ' C:\Temp\Edgecam\Instances is built one level at a time, and each missing folder
                 ' is created before the next level is appended.
                 dirpath = "C:\Temp"
@@ -67,7 +66,6 @@ Public Class CheckEvents
                 End If
 
                 Dim filename As String
-                filename = ""
                 filename = dirpath & "\instance" & id.ToString & ".txt"
 
                 ' Deleting and recreating leaves an empty marker file whose name alone carries the
@@ -84,14 +82,12 @@ Public Class CheckEvents
             If cmd = 57665 Then
                 ' The marker path is rebuilt from the current process ID and matches the name
                 ' created under command 1684.
-                Dim id As Integer = Process.GetCurrentProcess().Id()
+                Dim id As Integer = Process.GetCurrentProcess().Id
 
                 Dim dirpath As String
-                dirpath = ""
                 dirpath = "C:\Temp\Edgecam\Instances"
 
                 Dim filename As String
-                filename = ""
                 filename = dirpath & "\instance" & id.ToString & ".txt"
 
                 System.IO.File.Delete(filename)

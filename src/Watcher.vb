@@ -16,7 +16,6 @@ Public Class Watcher
     Public Shared Sub Run()
         'Create watched folder if it doesn't exist
         Dim dirpath1 As String
-        dirpath1 = ""
         dirpath1 = "C:\Temp"
         If Not System.IO.Directory.Exists(dirpath1) Then
             System.IO.Directory.CreateDirectory(dirpath1)
@@ -66,7 +65,7 @@ Public Class Watcher
             Dim requestID As Integer
             If Integer.TryParse(processID, requestID) AndAlso requestID = instanceID Then
 
-                Dim temppath As String = System.IO.Path.ChangeExtension(e.FullPath(), "temp")
+                Dim temppath As String = System.IO.Path.ChangeExtension(e.FullPath, "temp")
 
                 Dim fileread = False
 
